@@ -60,7 +60,27 @@ Public Class Form1
     End Sub
 
     Public Sub SaveGridChanges()
+        Dim connectionString = GetDBConnectionString()
 
+        Dim DeleteCriteria As String
+        ' Save replaces the whole staging table with the grid contents. The grid is the only copy
+        ' until the loop finishes, so a bad cell leaves the table partly refilled.
+        DeleteCriteria = "Delete from InvoiceProduct"
+
+
+        Using connection As New SqlConnection(connectionString)
+            connection.Open()
+            Using command As New SqlCommand(DeleteCriteria, connection)
+                command.ExecuteNonQuery()
+                For Each row As DataGridViewRow In DataGridView1.Rows
+
+                    ' Cells are read by position in the order Quantity, StockNumber, ProductTitle,
+                    ' CoverPrice, which matches the SELECT in FillTheGrid.
+                    AddInvoiceProduct(Int32.Parse(row.Cells(0).Value.ToString()), row.Cells(1).Value.ToString(), row.Cells(2).Value.ToString(), Decimal.Parse(row.Cells(3).Value.ToString()))
+
+                Next
+             End Using
+        End Using
     End Sub
     Public Sub AddInvoiceProduct(qty As Integer, stockNumber As String, title As String, coverPrice As Decimal)
         Using connection As New SqlConnection(GetDBConnectionString())
@@ -135,25 +155,25 @@ Public Class Form1
     End Function
 
     Public Sub ImportInvoiceFile(ByVal fileName As String)
-        Dim sr As StreamReader = New StreamReader(File.OpenRead(fileName))
-        ' The first lines of the file are headers and are discarded without being checked.
-        For I = 1 To DIAMOND_INVOICE_FILE_HEADER_LINES Step 1
-            sr.ReadLine()
-        Next
+        Using sr As New FileIO.TextFieldParser(fileName) With {.Delimiters = {","}, .HasFieldsEnclosedInQuotes = True}
+            ' The first lines of the file are headers and are discarded without being checked.
+            For I = 1 To DIAMOND_INVOICE_FILE_HEADER_LINES Step 1
+                sr.ReadLine()
+            Next
 
-        While Not sr.EndOfStream
-            ' This is a plain comma split with no quote handling, so a quoted field that contains
-            ' a comma shifts every later column.
-            Dim fields As String() = sr.ReadLine().Split(","c)
-            Dim qty As Integer = Integer.Parse(fields(0))
-            Dim stockNumber As String = fields(1).Replace("""", String.Empty)
-            ' Column 2 is skipped, and the title is read from column 3.
-            Dim ProductTitle As String = fields(3).Replace("""", String.Empty)
-            Dim CoverPrice As Decimal = Decimal.Parse(fields(4))
-            ' Each line is inserted on its own connection, so a parse failure stops the import
-            ' with all earlier lines already stored.
-            AddInvoiceProduct(qty, stockNumber, ProductTitle, CoverPrice)
-        End While
+            While Not sr.EndOfData
+                ' A quoted field keeps the commas it holds.
+                Dim fields As String() = sr.ReadFields()
+                Dim qty As Integer = Integer.Parse(fields(0))
+                Dim stockNumber As String = fields(1).Replace("""", String.Empty)
+                ' Column 2 is skipped, and the title is read from column 3.
+                Dim ProductTitle As String = fields(3).Replace("""", String.Empty)
+                Dim CoverPrice As Decimal = Decimal.Parse(fields(4))
+                ' Each line is inserted on its own connection, so a parse failure stops the import
+                ' with all earlier lines already stored.
+                AddInvoiceProduct(qty, stockNumber, ProductTitle, CoverPrice)
+            End While
+        End Using
     End Sub
     Public Sub ProcessDiamondInvoice()
         Using connection As New SqlConnection(GetDBConnectionString())
@@ -192,29 +212,7 @@ Public Class Form1
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
 
-        Dim connectionString = GetDBConnectionString()
-
-        Dim DeleteCriteria As String
-        ' Save replaces the whole staging table with the grid contents. The grid is the only copy
-        ' until the loop finishes, so a bad cell leaves the table partly refilled.
-        DeleteCriteria = "Delete from InvoiceProduct"
-
-
-        Using connection As New SqlConnection(connectionString)
-            connection.Open()
-            Using command As New SqlCommand(DeleteCriteria, connection)
-                command.ExecuteNonQuery()
-                For Each row As DataGridViewRow In DataGridView1.Rows
-
-                    ' Cells are read by position in the order Quantity, StockNumber, ProductTitle,
-                    ' CoverPrice, which matches the SELECT in FillTheGrid.
-                    AddInvoiceProduct(Int32.Parse(row.Cells(0).Value.ToString()), row.Cells(1).Value.ToString(), row.Cells(2).Value.ToString(), Decimal.Parse(row.Cells(3).Value.ToString()))
-
-                Next
-             End Using
-        End Using
-
-
+        SaveGridChanges()
         MessageBox.Show("Invoice Successfully Saved")
     End Sub
 
@@ -252,7 +250,7 @@ Public Class Form1
             For Each row As DataGridViewRow In DataGridView1.SelectedRows
                 ' The row is removed from the grid only. The database changes when Save rewrites
                 ' the table.
-                DataGridView1.Rows.Remove(row)
+                CType(row.DataBoundItem, DataRowView).Delete()
             Next
         Else
             MessageBox.Show("Please select at least one row to delete.")
