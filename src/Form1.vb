@@ -206,6 +206,7 @@ Public Class Form1
 
             connection.Close()
         End Using
+        FillTheGrid()
 
         MessageBox.Show("Successfully RMSUpdated")
     End Sub

@@ -72,6 +72,17 @@ Public Class Form1Tests
         Assert.Equal({"KNOWN", "OLD", 1D, 7.0}, items.Rows(0).ItemArray)
         Assert.Equal({"NEW", "NEW TITLE", 4.99D, 7.0}, items.Rows(1).ItemArray)
         Assert.Equal(3, Table("SELECT * FROM InvoiceProduct WHERE DateProcessed IS NOT NULL").Rows.Count)
+        ' Update RMS, its message closed, then Save must not stage the processed lines again.
+        form.Show()
+        Dim closeMessage As New Timer With {.Interval = 100, .Enabled = True}
+        AddHandler closeMessage.Tick, Sub()
+                                          closeMessage.Stop()
+                                          Application.OpenForms(Application.OpenForms.Count - 1).Close()
+                                      End Sub
+        form.Button4.PerformClick()
+        form.SaveGridChanges()
+        Assert.Equal(0, Table("SELECT * FROM InvoiceProduct").Rows.Count)
+        form.Close()
     End Sub
 
     <Fact>
