@@ -9,7 +9,7 @@ Public Class Form1
     ''' </summary>
     Public Const DIAMOND_INVOICE_FILE_HEADER_LINES = 4
     Dim _connString As String
-    Dim IsFirstTime As Boolean = False
+    Dim IsGridFilled As Boolean = False
     ''' <summary>
     ''' Event for Clicking File Open Button. 
     ''' Will Prompt  A File Open Dialog and Import the File Once the File is Opened. 
@@ -49,7 +49,7 @@ Public Class Form1
                         adapter.Fill(ds)
                         DataGridView1.DataSource = ds.Tables(0)
                         ' Refresh does nothing until the grid has been filled once.
-                        IsFirstTime = True
+                        IsGridFilled = True
                     End Using
                 End Using
             End Using
@@ -219,7 +219,7 @@ Public Class Form1
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         ' This is false only if the first fill failed, and in that case Refresh is ignored.
-        If (IsFirstTime = True) Then
+        If (IsGridFilled = True) Then
             Dim connectionString = GetDBConnectionString()
             Dim FillCriteria As String
             FillCriteria = "SELECT Quantity,StockNumber,ProductTitle,CoverPrice FROM InvoiceProduct;"
