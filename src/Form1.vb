@@ -155,15 +155,15 @@ Public Class Form1
     End Function
 
     Public Sub ImportInvoiceFile(ByVal fileName As String)
-        Using sr As New FileIO.TextFieldParser(fileName) With {.Delimiters = {","}, .HasFieldsEnclosedInQuotes = True}
+        Using parser As New FileIO.TextFieldParser(fileName) With {.Delimiters = {","}, .HasFieldsEnclosedInQuotes = True}
             ' The first lines of the file are headers and are discarded without being checked.
             For I = 1 To DIAMOND_INVOICE_FILE_HEADER_LINES Step 1
-                sr.ReadLine()
+                parser.ReadLine()
             Next
 
-            While Not sr.EndOfData
+            While Not parser.EndOfData
                 ' A quoted field keeps the commas it holds.
-                Dim fields As String() = sr.ReadFields()
+                Dim fields As String() = parser.ReadFields()
                 Dim qty As Integer = Integer.Parse(fields(0))
                 Dim stockNumber As String = fields(1).Replace("""", String.Empty)
                 ' Column 2 is skipped, and the title is read from column 3.
